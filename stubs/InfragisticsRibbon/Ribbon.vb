@@ -1,6 +1,5 @@
 ' Stand-in for the Infragistics ribbon library (Infragistics.Windows.Ribbon): only the members that
 ' the editor uses, each handed on to WPF's own ribbon (System.Windows.Controls.Ribbon)
-Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Ribbon
 Imports System.Windows.Markup
