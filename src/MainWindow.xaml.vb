@@ -209,7 +209,7 @@ Public Class MainWindow
 
     Private Sub CheckForUpdatesBtn_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim Updater As New UpdateManager("Process Prompt", My.Application.Info.Version, "http://www.vendor.example/Software/ProcPrompt/LatestVersion.xml", "http://www.vendor.example/Software/ProcPrompt/ProcPrompt.zip")
+            Dim Updater As New UpdateManager("Process Prompt", My.Application.Info.Version, "https://www.vendor.example/Software/ProcPrompt/LatestVersion.xml", "https://www.vendor.example/Software/ProcPrompt/ProcPrompt.zip")
             If Updater.IsUpdateAvailable(True) Then
                 Updater.ShowDownloadDialog()
             End If

@@ -12,8 +12,8 @@ Public Class SaveConfigDialog
 
     Private Sub OKBtn_Click(sender As Object, e As RoutedEventArgs) Handles OKBtn.Click
 
-        ' Only an empty box is rejected here; a path made only of spaces passes through.
-        If String.IsNullOrEmpty(FilePathBox.Text) Then
+        ' An empty box or one holding only spaces is rejected.
+        If String.IsNullOrWhiteSpace(FilePathBox.Text) Then
             MessageBox.Show("Please enter a file path", "No Save File Path Specified", MessageBoxButton.OK, MessageBoxImage.Warning)
             Exit Sub
         End If
