@@ -44,14 +44,14 @@ Public Class MainWindow
             ''Add the most recent item at the top, so go backwards through the file list (which is ordered by most recent first)
             For Counter = _RecentlyAccessedFiles.Count - 1 To 0 Step -1
                 ' Buttons are appended, so the last entry in the list becomes the top menu item.
-                AddRecentReportSettingItem(_RecentlyAccessedFiles.Item(Counter))
+                AddRecentFileItem(_RecentlyAccessedFiles.Item(Counter))
             Next
         Catch ex As Exception
             MessageBox.Show("Error loading recently used files: " & ex.Message, "Error Loading MRU List", MessageBoxButton.OK, MessageBoxImage.Exclamation)
         End Try
     End Sub
 
-    Private Sub AddRecentReportSettingItem(ByVal RecentItem As String)
+    Private Sub AddRecentFileItem(ByVal RecentItem As String)
         Dim NewItem As New ButtonTool With {
                 .Caption = Path.GetFileName(RecentItem),
                 .Tag = RecentItem,
