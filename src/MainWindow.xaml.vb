@@ -417,12 +417,12 @@ Public Class MainWindow
         ' never copy.
         If String.IsNullOrEmpty(_CurrentFile.FilePath) Then
             'This is a new file so first we need to ask the user where they want to save it and if they wish to duplicate the program files and their settings are automatically included
-            Dim SaveFileDialog As New SaveConfigDialog
-            If SaveFileDialog.ShowDialog Then
+            Dim SaveConfigWin As New SaveConfigDialog
+            If SaveConfigWin.ShowDialog Then
                 ' FilePath is set before SaveToFile runs, so if the write fails later saves still
                 ' go to this path without asking again.
-                _CurrentFile.FilePath = SaveFileDialog.FilePath
-                CopyFilesToConfigLocation = SaveFileDialog.Copy
+                _CurrentFile.FilePath = SaveConfigWin.FilePath
+                CopyFilesToConfigLocation = SaveConfigWin.Copy
                 Me.Title = Path.GetFileName(_CurrentFile.FilePath) & "  -  Process Prompt Config Editor"
             Else
                 'User has cancelled out of dialog or not provided all info, stop trying to save config file data
